@@ -328,7 +328,7 @@ Public Class clsW3DPackage
                 Case "TYPE"
                     ' The TYPE block gives the type name at +32 and, at +8, how many containers of
                     ' this type follow.
-                    HSearched = getString(WFile.getBytes, ctr + 32, 32)
+                    HSearched = CutName(getString(WFile.getBytes, ctr + 32, 32))
                     HOffset = getInteger(WFile.getBytes, ctr + 8)
                     'meinen Container Array erweitern und das Ergebnis eintragen
                     AddContainerType(HSearched, HOffset)
