@@ -333,7 +333,8 @@ Err1:
         Dim Num As Integer
         Dim NextConts(0) As Integer
 
-        Num = 0
+        ' The cursor starts at byte 6, as in getValuePos, so the XDataBank's Section is read at byte 7.
+        Num = 6
         ' Objects are numbered in output order from the shared counter, so XML ids and tree labels
         ' come from the same walk.
         aObjID = aObjID + 1

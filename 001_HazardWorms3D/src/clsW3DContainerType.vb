@@ -540,7 +540,7 @@ Friend Class clsW3DContainerType
                 AddByteIdent("Test3", 1, ByteIdentType.bString)
                 AddByteIdent("Test4", 1, ByteIdentType.bString)
             Case "XDataBank"
-                AddByteIdent("Section", 7, ByteIdentType.bByte)
+                AddByteIdent("Section", 1, ByteIdentType.bByte)
             ' These register no fields here, so IdentBytes stays empty for them.
             Case "XContainer", "XResourceDetails"
                 'Do nothing, containers identified in xpackage

@@ -355,6 +355,7 @@ Public Class clsW3DPackage
 
                 Case "CTNR"
                     contTypFound = False
+                    ContLength = 0
                     cAccTypeNum = cAccTypeNum + 1
                     'ermittel was der nächste Container ist
                     'And set adjacent infos like length of what my know data structure
