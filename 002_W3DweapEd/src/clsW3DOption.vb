@@ -49,7 +49,7 @@ Class clsW3DOptionNumber
         aTextBox.Width = 64
     End Sub
 
-    Protected Overrides Sub aTextBox_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles aTextBox.Leave
+    Protected Overrides Sub aTextBox_Leave(ByVal sender As Object, ByVal e As System.EventArgs)
 
         Dim MyValue As String = DecLocal(aTextBox.Text)
 
