@@ -24,13 +24,17 @@ Public Class frmMain
   Private Sub DLLVersionCheck()
     Try
       ' The library is used only inside DLLVersionCheck2, so a missing or outdated file raises its
-      ' exception at this call, where it can still be caught.
+      ' exception at this call, where it can still be caught. Mono reports a missing library as a
+      ' BadImageFormatException.
       DLLVersionCheck2()
 
     Catch ex As MissingMethodException
       DLLOldVersion()
 
     Catch ex As IO.FileNotFoundException
+      DLLFileNotFound()
+
+    Catch ex As BadImageFormatException
       DLLFileNotFound()
 
     End Try
