@@ -202,7 +202,12 @@ Err1:
             Dim tbyte As Byte
             Dim tint As Integer
 
-            myPos = Me.getValuePos(Name) + .Position
+            ' As in getProperty, a fixed field sits at its own Position.
+            If .isFixed Then
+                myPos = .Position
+            Else
+                myPos = Me.getValuePos(Name) + .Position
+            End If
 
             Select Case .Type
                 Case ByteIdentType.bNone
@@ -291,10 +296,14 @@ Err1:
             For i = 1 To Me.BaseType.IdentBytes.Count
                 tstr = Me.BaseType.IdentBytes(i).Name
                 Check = True
-                If getName = tstr Then Return First
-                ' A field whose Requirement property is false is skipped and takes no bytes. The
-                ' Requirement field must convert to Boolean.
+                ' A field whose Requirement property is false is skipped and takes no bytes, so this
+                ' record has no such field: asking for it raises ArgumentException, as an unknown
+                ' name does. The Requirement field must convert to Boolean.
                 If Me.BaseType.IdentBytes(i).Requirement <> "" Then Check = Me.getProperty(Me.BaseType.IdentBytes(i).Requirement)
+                If getName = tstr Then
+                    If Check Then Return First
+                    Throw New ArgumentException("'" & getName & "' is not in this record.")
+                End If
                 If Check Then
                     If Me.BaseType.IdentBytes(i).ValueNum < 1 Then
                     ElseIf Me.BaseType.IdentBytes(i).ValueNum = 1 Then
@@ -507,12 +516,13 @@ Err1:
                 newNode = meNode.Add("Value = " & newlink)
                 ' From number 500 on, only the Value node is added. Name and Flags are skipped,
                 ' and the target is still drawn.
-                If myOffset >= 500 Then Exit Sub
-                newNode = meNode.Add("Name = " & Me.getPropertyStr("Name", First))
-                newNode = meNode.Add("Flags = " & Me.getPropertyStr("Flags", First))
-                ' The tag names the field as "O:<ID>->Flags", e.g. "O:12->Flags".
-                newNode.Tag = "O:" + CStr(ID) + "->Flags"
-                Me.Parent.CheckSel(newNode)
+                If myOffset < 500 Then
+                    newNode = meNode.Add("Name = " & Me.getPropertyStr("Name", First))
+                    newNode = meNode.Add("Flags = " & Me.getPropertyStr("Flags", First))
+                    ' The tag names the field as "O:<ID>->Flags", e.g. "O:12->Flags".
+                    newNode.Tag = "O:" + CStr(ID) + "->Flags"
+                    Me.Parent.CheckSel(newNode)
+                End If
             Case Else
                 Me.DrawAllNormalNodes(meNode, aObjID, Complex, DontDrawName)
         End Select

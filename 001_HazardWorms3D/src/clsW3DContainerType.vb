@@ -169,7 +169,7 @@ Friend Class clsW3DContainerType
     Friend Function AddAction(ByVal ActionName As String) As Integer
         ' Actions(0) is left empty, so the first action is returned as index 1.
         Dim Idx As Integer = UBound(Actions) + 1
-        ReDim Actions(Idx)
+        ReDim Preserve Actions(Idx)
 
         Actions(Idx) = ActionName
 

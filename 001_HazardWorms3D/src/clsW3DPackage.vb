@@ -107,8 +107,8 @@ Public Class clsW3DPackage
         Dim OCont As clsW3DContainer
 
         ' The "O:" form uses the number directly as a 1-based collection index. Any other name is
-        ' looked up as a key and then re-read through its ID. Only ArgumentException is caught
-        ' here; when it is, Nothing is returned after the message.
+        ' looked up as a key and then re-read through its ID. An unknown name, or an "O:" number
+        ' that is no index, returns Nothing after the message.
         SepPos = InStr(VarName, ClassSep, CompareMethod.Text)
         Try
             ConName = Mid(VarName, 1, SepPos - 1)
@@ -119,7 +119,7 @@ Public Class clsW3DPackage
                 ContID = Container(ConName).ID
             End If
             OCont = Container.Item(ContID)
-        Catch ex As ArgumentException
+        Catch ex As Exception When TypeOf ex Is ArgumentException Or TypeOf ex Is IndexOutOfRangeException Or TypeOf ex Is InvalidCastException Or TypeOf ex Is OverflowException
             MsgBox("Container '" & VarName & "' not found!", MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Error")
             Exit Function
         End Try
@@ -479,7 +479,8 @@ Public Class clsW3DPackage
         Else
             tCont = Container(VarName)
         End If
-        GetContainerType = tCont.BaseType.Name
+        ' An unknown name has had its message from VariableCont and gives Nothing.
+        If tCont IsNot Nothing Then GetContainerType = tCont.BaseType.Name
     End Function
     Public Function GetVariableType(ByVal VarName As String) As String
         Dim ProPos As Integer
@@ -489,7 +490,8 @@ Public Class clsW3DPackage
         tCont = VariableCont(VarName)
         ProPos = InStr(VarName, Seperator) + Len(Seperator)
         PropName = Mid(VarName, ProPos)
-        ' Any type without a case here reports "None".
+        ' Any type without a case here reports "None", and so does an unknown container.
+        If tCont Is Nothing Then Return "None"
         Select Case tCont.BaseType.IdentBytes(PropName).Type
             Case ByteIdentType.bByte : Return "Byte"
             Case ByteIdentType.bShort : Return "Short"
@@ -522,7 +524,7 @@ Public Class clsW3DPackage
                 ContID = Container(ConName).ID
             End If
             OCont = Container.Item(ContID)
-        Catch ex As ArgumentException
+        Catch ex As Exception When TypeOf ex Is ArgumentException Or TypeOf ex Is IndexOutOfRangeException Or TypeOf ex Is InvalidCastException Or TypeOf ex Is OverflowException
             Return False
         End Try
         If OCont Is Nothing Then

@@ -24,6 +24,32 @@ Public Class PackageTests
         Return IO.Path.Combine(Folder, "WeapTwk.xom")
     End Function
 
+    ''' <summary>
+    ''' An archive of an XDataBank whose Count references all point at one TeamPersistDataContainer
+    ''' with RoundsWon, the archive's last byte. The references have no name (string 0).
+    ''' </summary>
+    Private Function ManyReferences(ByVal Count As Integer, Optional ByVal RoundsWon As Byte = 7) As String
+        Dim Data As New IO.MemoryStream
+        Dim Out As New IO.BinaryWriter(Data)
+        Dim VarNum = Sub(Value As Integer)
+                         If Value < &H80 Then Out.Write(CByte(Value)) Else Out.Write({CByte(&H80 + Value Mod &H80), CByte(Value \ &H80)})
+                     End Sub
+        Out.Write(Text.Encoding.ASCII.GetBytes("MOIK")) : Out.Write(New Byte(59) {})
+        For Each Block In {("XDataBank", 1), ("XContainerResourceDetails", Count), ("TeamPersistDataContainer", 1)}
+            Out.Write(Text.Encoding.ASCII.GetBytes("TYPE")) : Out.Write(0) : Out.Write(Block.Item2) : Out.Write(New Byte(19) {})
+            Out.Write(Text.Encoding.ASCII.GetBytes(Block.Item1.PadRight(32, ChrW(0))))
+        Next
+        Out.Write(Text.Encoding.ASCII.GetBytes("CTNR")) : Out.Write(New Byte() {0, 0, 0, 1}) : VarNum(Count)
+        For i As Integer = 2 To Count + 1 : VarNum(i) : Next
+        For i As Integer = 1 To Count
+            Out.Write(Text.Encoding.ASCII.GetBytes("CTNR")) : Out.Write(New Byte(2) {}) : VarNum(Count + 2) : Out.Write(New Byte() {0, 1})
+        Next
+        Out.Write(Text.Encoding.ASCII.GetBytes("CTNR")) : Out.Write(New Byte() {0, 0, 0, RoundsWon})
+        Dim File As String = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())
+        IO.File.WriteAllBytes(File, Data.ToArray())
+        Return File
+    End Function
+
     <Fact> Public Sub Load_FindsEachWeaponByNameWithItsKindAndValues()
         Dim Pack = Loaded()
         Assert.Equal("BaseWeaponContainer", Pack.GetContainerType("kWeaponSkipGo"))
@@ -90,6 +116,13 @@ Public Class PackageTests
         Assert.Equal("false", Pack("kWeaponClusterGrenade->#hasCameraID#"))
         Assert.Equal("ClusterGrenade_PayloadGraphicsResourceID", Pack("kWeaponClusterGrenade->PayloadGraphicsResourceID"))
         Assert.Equal("4", Pack("kWeaponClusterGrenade->BombletMinSpeed"))
+        Using Answer As New MsgBoxAnswer
+            Assert.Null(Pack("kWeaponClusterGrenade->CameraId"))
+            Pack("kWeaponClusterGrenade->CameraId") = "GrenadeCam"
+            Assert.False(Pack.HasVariable("kWeaponClusterGrenade->CameraId"))
+            Assert.Equal({"Error: Property 'kWeaponClusterGrenade->CameraId' not found!", "Error: Property 'kWeaponClusterGrenade->CameraId' not found!"}, Answer.Shown)
+        End Using
+        Assert.Equal("ClusterGrenade_PayloadGraphicsResourceID", Pack("kWeaponClusterGrenade->PayloadGraphicsResourceID"))
     End Sub
 
     <Fact> Public Sub Variable_WritesValuesInPlaceAndStringsThroughTheStringTable()
@@ -176,6 +209,18 @@ Public Class PackageTests
         Assert.Equal({"Value = obj-7", "Name = kWeaponBazooka", "Flags = 1", "PayloadWeaponPropertiesContainer (obj-7)"}, Reference.Nodes.Cast(Of TreeNode)().Select(Function(Node) Node.Text))
         Assert.Contains("O:4->Flags", Tags)
         Assert.Contains("O:13->WormDamageRadius", Tags)
+    End Sub
+
+    <Fact> Public Sub ToTreeNodes_ComplexView_DrawsTheTargetsOfReferencesNumbered500AndMoreAsToXMLNumbersThem()
+        Dim Pack = Loaded(ManyReferences(251))
+        Assert.Contains("    <XContainerResourceDetails id='obj-502'>" & vbCrLf & "      <Value href='obj-503'/>", Pack.ToXML())
+        Dim Tree As New TreeView
+        Pack.ToTreeNodes(Tree.Nodes, True)
+        Dim Bank As TreeNode = Tree.Nodes(0)
+        Assert.Equal({"Value = obj-499", "Name = ", "Flags = 1", "TeamPersistDataContainer (obj-499)"}, Bank.Nodes(249).Nodes.Cast(Of TreeNode)().Select(Function(Node) Node.Text))
+        Assert.Equal("XContainerResourceDetails (obj-500)", Bank.Nodes(250).Text)
+        Assert.Equal({"Value = obj-501", "TeamPersistDataContainer (obj-501)"}, Bank.Nodes(250).Nodes.Cast(Of TreeNode)().Select(Function(Node) Node.Text))
+        Assert.Equal("XContainerResourceDetails (obj-502)", Bank.Nodes(251).Text)
     End Sub
 
     <Fact> Public Sub VariableListAndTypes_DescribeTheArchiveWithoutMessages()
