@@ -65,6 +65,8 @@ Public Class PackageTests
         Assert.Equal("1.5", Pack("kWeaponFirePunch->Radius"))
         Assert.Equal("2", Pack("kWeaponShotgun->NumberOfBullets"))
         Assert.False(Pack.isUnsaved)
+        ' A last byte of "C" starts no further CTNR marker.
+        Assert.Equal("67", Loaded(ManyReferences(1, AscW("C"c)))("O:3->RoundsWon"))
     End Sub
 
     <Fact> Public Sub Load_StopsWithAMessageOnAMissingFileAnUnknownBlockOrAnUndeclaredContainer()
@@ -172,6 +174,12 @@ Public Class PackageTests
         Dim Other As String = IO.Path.Combine(IO.Path.GetDirectoryName(File), "Other.xom")
         Assert.True(Again.Save(Other))
         Assert.Equal(IO.File.ReadAllBytes(File), IO.File.ReadAllBytes(Other))
+
+        ' A path without a dot keeps its former file beside it, as Path.old.
+        Dim NoDot As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+        Assert.True(Again.Save(NoDot))
+        Assert.True(Loaded(NoDot).Save())
+        Assert.Equal(IO.File.ReadAllBytes(File), IO.File.ReadAllBytes(NoDot & ".old"))
     End Sub
 
     <Fact> Public Sub ToXML_WritesTheDataBankItsReferencesAndTheirContainers()

@@ -3,8 +3,8 @@ Imports System.Drawing.Drawing2D
 Imports System.Windows.Forms
 
 ''' <summary>
-''' Draws straight onto the target control with a new Graphics object on each call. Nothing is kept,
-''' so anything the control paints later covers the drawing.
+''' Draws straight onto the target control with a new Graphics object on each call, released when
+''' the call ends. Nothing is kept, so anything the control paints later covers the drawing.
 ''' </summary>
 Class DrawMaster
 
@@ -76,11 +76,17 @@ Private Brush As SolidBrush = New SolidBrush(Color.Black)
   Friend Sub Clear()
     If noInit() Then Exit Sub
 
-    aTarget.CreateGraphics().Clear(aTarget.BackColor)
+    Using G As Graphics = aTarget.CreateGraphics()
+      G.Clear(aTarget.BackColor)
+    End Using
   End Sub
 
   Friend Sub ForceRedraw()
-    aTarget.CreateGraphics.Flush(FlushIntention.Sync)
+    If noInit() Then Exit Sub
+
+    Using G As Graphics = aTarget.CreateGraphics()
+      G.Flush(FlushIntention.Sync)
+    End Using
   End Sub
 
 #End Region
@@ -91,35 +97,43 @@ Private Brush As SolidBrush = New SolidBrush(Color.Black)
     If noInit() Then Exit Sub
 
     ' A point is drawn as a line one unit long, from X to X + 1.
-    aTarget.CreateGraphics().DrawLine(Pen, X, Y, X + 1, Y)
+    Using G As Graphics = aTarget.CreateGraphics()
+      G.DrawLine(Pen, X, Y, X + 1, Y)
+    End Using
   End Sub
 
   Friend Sub DrawLine(ByVal X1 As Single, ByVal Y1 As Single, ByVal X2 As Single, ByVal Y2 As Single)
     If noInit() Then Exit Sub
 
-    aTarget.CreateGraphics().DrawLine(Pen, X1, Y1, X2, Y2)
+    Using G As Graphics = aTarget.CreateGraphics()
+      G.DrawLine(Pen, X1, Y1, X2, Y2)
+    End Using
   End Sub
 
   Friend Sub DrawCircle(ByVal X As Single, ByVal Y As Single, ByVal Width As Single, ByVal Height As Single, Optional ByVal Fill As Boolean = False)
     If noInit() Then Exit Sub
 
-    If Fill = False Then
-      ' X and Y give the centre. For example, X = 50 with Width = 20 gives a left edge of 40.
-      aTarget.CreateGraphics().DrawEllipse(Pen, X - (Width / 2), Y - (Height / 2), Width, Height)
-    Else
-      aTarget.CreateGraphics().FillEllipse(Brush, X - (Width / 2), Y - (Height / 2), Width, Height)
-    End If
+    Using G As Graphics = aTarget.CreateGraphics()
+      If Fill = False Then
+        ' X and Y give the centre. For example, X = 50 with Width = 20 gives a left edge of 40.
+        G.DrawEllipse(Pen, X - (Width / 2), Y - (Height / 2), Width, Height)
+      Else
+        G.FillEllipse(Brush, X - (Width / 2), Y - (Height / 2), Width, Height)
+      End If
+    End Using
   End Sub
 
   Friend Sub DrawBox(ByVal X1 As Single, ByVal Y1 As Single, ByVal X2 As Single, ByVal Y2 As Single, Optional ByVal Fill As Boolean = False)
     If noInit() Then Exit Sub
 
-    If Fill = False Then
-      ' X2 and Y2 are used as the width and height, not as the opposite corner.
-      aTarget.CreateGraphics().DrawRectangle(Pen, X1, Y1, X2, Y2)
-    Else
-      aTarget.CreateGraphics().FillRectangle(Brush, X1, Y1, X2, Y2)
-    End If
+    Using G As Graphics = aTarget.CreateGraphics()
+      If Fill = False Then
+        ' X2 and Y2 are used as the width and height, not as the opposite corner.
+        G.DrawRectangle(Pen, X1, Y1, X2, Y2)
+      Else
+        G.FillRectangle(Brush, X1, Y1, X2, Y2)
+      End If
+    End Using
   End Sub
 
 #End Region

@@ -8,7 +8,8 @@ Class clsFile
     Private Unloaded As Boolean = True
     Public ReadOnly Property Length() As Integer
         Get
-            Length = UBound(aBytes)
+            ' The number of bytes, 0 while nothing is loaded.
+            If Unloaded Then Length = 0 Else Length = aBytes.Length
         End Get
     End Property
 #End Region
@@ -85,7 +86,8 @@ Class clsFile
             aLast = GetLast(Filename, ".")
             aLast = Len(Filename) - aLast
             Dim NewDest As String
-            NewDest = MidLeft(Filename, -aLast) & "old"
+            ' A name without a dot keeps all of it: vital_mdl --> vital_mdl.old
+            If aLast = Len(Filename) Then NewDest = Filename & ".old" Else NewDest = MidLeft(Filename, -aLast) & "old"
             If FileIsPresent(NewDest) Then
                 Kill(NewDest)
             End If

@@ -195,13 +195,14 @@ L0:
   End Sub
   ''' <summary>
   ''' Linear scan from StartOffset that tests the first character and then compares Len(FindValue)
-  ''' bytes. Returns the first match index or -1. FindValue must not be empty.
+  ''' bytes. Returns the first match index or -1. FindValue must not be empty. The scan ends where
+  ''' fewer than Len(FindValue) bytes are left, as no match can start there.
   ''' </summary>
   Friend Function findString(ByRef ByteArray() As Byte, ByRef StartOffset As Integer, ByVal FindValue As String) As Integer
     Dim blnFound As Boolean = False
     Dim Loopcount As Integer
 
-    For Loopcount = StartOffset To UBound(ByteArray)
+    For Loopcount = StartOffset To UBound(ByteArray) - Len(FindValue) + 1
       If ByteArray(Loopcount) = Asc(Mid(FindValue, 1, 1)) Then
         If getString(ByteArray, Loopcount, Len(FindValue)) = FindValue Then
           blnFound = True
@@ -214,7 +215,7 @@ L0:
     If blnFound = True Then Return Loopcount Else Return -1
 
   End Function
-  '' Binary search a string in a Byte Array
+  '' Search a string in a Byte Array, jumping from one byte equal to its first character to the next
   Friend Function findString2(ByRef ByteArray() As Byte, ByRef StartOffset As Integer, ByVal FindValue As String) As Integer
     Dim Loopcount As Integer
     Dim result As Integer
@@ -223,9 +224,10 @@ L0:
     result = -1
 
     Do
-      Loopcount = Array.BinarySearch(ByteArray, Loopcount, UBound(ByteArray) - Loopcount + 1, Asc(Mid(FindValue, 1, 1)))
+      Loopcount = Array.IndexOf(ByteArray, CByte(Asc(Mid(FindValue, 1, 1))), Loopcount)
 
-      If Loopcount >= 0 Then
+      ' No match can start where fewer than Len(FindValue) bytes are left.
+      If Loopcount >= 0 And Loopcount <= UBound(ByteArray) - Len(FindValue) + 1 Then
         If getString(ByteArray, Loopcount, Len(FindValue)) = FindValue Then
           result = Loopcount
         Else
@@ -402,6 +404,7 @@ L0:
     Return retVal
 
 Error_Open:
+    If aStream IsNot Nothing Then aStream.Close()
     MsgBox("Error opening '" & Path & "' for read.", MsgBoxStyle.Exclamation, "Error")
     Return retVal
   End Function
@@ -474,6 +477,8 @@ Error_Open:
       Return Mid(Filepath, Int + 1)
     Else
       Pos = GetLast(Filepath, ".")
+      ' Without a dot the whole name is kept.
+      If Pos = 0 Then Pos = Len(Filepath) + 1
       Return Mid2(Filepath, Int + 1, Pos - 1)
     End If
   End Function
@@ -483,6 +488,10 @@ Error_Open:
     Dim Int As Integer
 
     Int = GetLast(Filepath, ".")
+    ' A path without a dot has no extension.
+    If Int = 0 Then
+      Return ""
+    End If
     ' Stepping back one position keeps the dot in the result.
     If includeDot = True Then
       Int = Int - 1
@@ -547,8 +556,9 @@ Error_Open:
   '' safer File Exec without WSC
   Friend Sub myExec(ByRef Path As String, Optional ByRef addParam As String = "")
     If FileIsPresent(Path) Then
-      ' addParam is appended as-is, so it must begin with a space. Shell returns without waiting.
-      Shell(Path & addParam, AppWinStyle.NormalFocus, False, -1)
+      ' addParam is appended as-is, so it must begin with a space. Path is quoted, as it may hold
+      ' spaces. Shell returns without waiting.
+      Shell(Chr(34) & Path & Chr(34) & addParam, AppWinStyle.NormalFocus, False, -1)
     End If
   End Sub
 

@@ -46,8 +46,8 @@ Module modMath
       Case 1 : Return Pow(Abs(Number), 1 / aWurzel)
 
       Case -1
-        ' A negative Number with a positive odd root gives a negative root: Wurzel(-8, 3) = -2. An
-        ' even root shows an error and returns 0.
+        ' A negative Number with an odd root gives a negative root: Wurzel(-8, 3) = -2. An even
+        ' root, positive or negative, shows an error and returns 0.
         If aWurzel > 0 Then
           Dim unevenNumber As Long = 0
           ' The root is rounded to a whole number before the parity test, so 3.4 counts as odd.
@@ -59,6 +59,7 @@ Module modMath
             End Select
           End If
         Else
+          If (Abs(aWurzel) And 1) = 0 Then MsgBox("Root Calculation Error!", MsgBoxStyle.Critical, "Root Calculation Error") : Exit Function
           Return -Pow(Abs(Number), 1 / aWurzel)
         End If
     End Select

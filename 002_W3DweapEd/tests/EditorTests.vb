@@ -186,6 +186,14 @@ Public Class EditorTests
         Assert.False(WPack.isUnsaved)
     End Sub
 
+    <Fact> Public Sub Helpers_FindAStringInUnsortedBytesAndInvertBlack()
+        Dim Bytes() As Byte = Text.Encoding.ASCII.GetBytes("xxCTNRabcCTNRzC")
+        Assert.Equal(2, modFile.findString2(Bytes, 0, "CTNR"))
+        Assert.Equal(9, modFile.findString2(Bytes, 3, "CTNR"))
+        Assert.Equal(-1, modFile.findString2(Bytes, 10, "CTNR"))
+        Assert.Equal(Drawing.Color.FromArgb(255, 1, 128), modGraph.Negative(Drawing.Color.FromArgb(0, 255, 128), True))
+    End Sub
+
     <Fact> Public Sub About_ShowsTheProgramNameAndVersion()
         Start()
         Using Answer As New MsgBoxAnswer
