@@ -13,8 +13,6 @@ Friend Class clsW3DContainer
 
     Private Parent As clsW3DPackage
 
-    Private aDelta As Integer
-
     Private aName As String
 
 #End Region
@@ -112,11 +110,8 @@ Friend Class clsW3DContainer
         ' Any error ends the loop without a message. Index 0 of Actions is not processed.
         On Error GoTo Err1
         Dim i As Integer
-        Dim Requirement As String
         With Me.BaseType
             For i = 1 To UBound(.Actions)
-                Requirement = .Actions(i)
-
                 Select Case .Actions(i)
                     ' Renames the record whose ID is stored in this record's Value field, using
                     ' this record's Name field.
@@ -199,7 +194,6 @@ Err1:
     Public Sub setProperty(ByVal Name As String, ByVal Value As Object)
         With CType(Me.BaseType.IdentBytes(Name), aByteIdent)
             Dim myPos As Integer
-            Dim tbyte As Byte
             Dim tint As Integer
 
             ' As in getProperty, a fixed field sits at its own Position.
@@ -214,7 +208,7 @@ Err1:
                 Case ByteIdentType.bBoolean : setBoolean(Me.Parent.WFile.getBytes, StartOffset + myPos, CBool(Value), 1)
                 ' bBoolBig is read like bBoolean but is never written.
                 Case ByteIdentType.bBoolBig 'do nothing
-                Case ByteIdentType.bByte : tbyte = CByte(Value) : setByte(Me.Parent.WFile.getBytes, StartOffset + myPos, tbyte)
+                Case ByteIdentType.bByte : setByte(Me.Parent.WFile.getBytes, StartOffset + myPos, CByte(Value))
                 Case ByteIdentType.bShort : setShort(Me.Parent.WFile.getBytes, StartOffset + myPos, CShort(Value))
                 Case ByteIdentType.bInteger : setInteger(Me.Parent.WFile.getBytes, StartOffset + myPos, CInt(Value))
                 ' CType to UInt32 throws for negative or too-large values.
@@ -255,19 +249,14 @@ Err1:
     End Function
 
     Public Sub setPropertyStr(ByVal Name As String, ByVal Value As String)
-        Dim tb As Boolean
-        Dim tf As Single
-
         With CType(Me.BaseType.IdentBytes(Name), aByteIdent)
             Select Case .Type
                 Case ByteIdentType.bBoolean, ByteIdentType.bBoolBig
                     ' Only "true" (any case) sets the flag; any other text clears it.
-                    tb = (LCase(Value) = "true")
-                    Me.setProperty(Name, tb)
+                    Me.setProperty(Name, LCase(Value) = "true")
                 Case ByteIdentType.bFloat
                     ' DecLocal runs before CSng because CSng parses with the current culture.
-                    tf = CSng(DecLocal(Value))
-                    Me.setProperty(Name, tf)
+                    Me.setProperty(Name, CSng(DecLocal(Value)))
                 Case ByteIdentType.bUInteger
                     ' Bad or out-of-range text raises an exception.
                     Me.setProperty(Name, UInt32.Parse(Value))
@@ -354,7 +343,6 @@ Err1:
             Case "XDataBank"
                 Dim curOffset As Integer = 8
                 Dim RemainItems As Integer
-                Dim Delta As Integer = Me.Parent.WFile.Length
                 Dim tInt As Integer
 
                 AddTextLine(Text, "      <Section>" & Me.getPropertyStr("Section", Num) & "</Section>", False)
@@ -407,7 +395,7 @@ Err1:
     Private Sub getXMLContainer(ByRef Text As String, ByRef aObjID As Integer)
         Dim First As Integer = 6
         Dim Check As Boolean
-        Dim XTQ As Boolean
+        Dim Visible As Boolean
         Dim i As Integer
         Dim tstr As String
         Dim tValue As String
@@ -415,17 +403,17 @@ Err1:
         For i = 1 To Me.BaseType.IdentBytes.Count
             tstr = Me.BaseType.IdentBytes(i).Name
             Check = True
-            XTQ = True
+            Visible = True
             ' Only a leading "#" hides a field here. A hidden field is still read so the next
             ' field's offset stays correct.
-            If Mid(tstr, 1, 1) = "#" Then XTQ = False
+            If Mid(tstr, 1, 1) = "#" Then Visible = False
             If Me.BaseType.IdentBytes(i).Requirement <> "" Then Check = Me.getProperty(Me.BaseType.IdentBytes(i).Requirement)
             If Check Then
                 If Me.BaseType.IdentBytes(i).ValueNum < 1 Then
                     AddTextLine(Text, "      <" & tstr & "/>", False)
                 ElseIf Me.BaseType.IdentBytes(i).ValueNum = 1 Then
                     tValue = Me.getPropertyStr(tstr, First)
-                    If XTQ Then AddTextLine(Text, "      <" & tstr & ">" & tValue & "</" & tstr & ">", False)
+                    If Visible Then AddTextLine(Text, "      <" & tstr & ">" & tValue & "</" & tstr & ">", False)
                 Else
                     If InStr(Me.BaseType.IdentBytes(i).Name, "->") = 0 Then
                         tValue = "      <" & tstr & " "
@@ -436,7 +424,7 @@ Err1:
                             tValue &= Me.BaseType.IdentBytes(i).ValueNames(VarNum) & "='" & Me.getPropertyStr(tstr & "->" & Me.BaseType.IdentBytes(i).ValueNames(VarNum), First) & "' "
                         Next
                         tValue &= "/>"
-                        If XTQ Then AddTextLine(Text, tValue, False)
+                        If Visible Then AddTextLine(Text, tValue, False)
                     End If
                 End If
             End If
@@ -488,7 +476,6 @@ Err1:
             Case "XDataBank"
                 Dim curOffset As Integer = 8
                 Dim RemainItems As Integer
-                Dim Delta As Integer = Me.Parent.WFile.Length
                 Dim tInt As Integer
 
                 newNode = meNode.Add("Section = " & Me.getPropertyStr("Section", First))
@@ -537,7 +524,7 @@ Err1:
     Private Sub DrawAllNormalNodes(ByRef meNode As TreeNodeCollection, ByRef aObjID As Integer, Optional ByVal Complex As Boolean = False, Optional ByVal DontDrawName As Boolean = False)
         Dim First As Integer = 6
         Dim Check As Boolean
-        Dim XTQ As Boolean
+        Dim Visible As Boolean
         Dim i As Integer
         Dim tstr As String
         Dim tValue As String
@@ -545,24 +532,24 @@ Err1:
         For i = 1 To Me.BaseType.IdentBytes.Count
             tstr = Me.BaseType.IdentBytes(i).Name
             Check = True
-            XTQ = True
+            Visible = True
             ' Here "#" anywhere in the name hides the field. Hidden fields are still read to move
             ' the cursor.
-            If InStr(tstr, "#", CompareMethod.Text) > 0 Then XTQ = False
+            If InStr(tstr, "#", CompareMethod.Text) > 0 Then Visible = False
             If Me.BaseType.IdentBytes(i).Requirement <> "" Then Check = Me.getProperty(Me.BaseType.IdentBytes(i).Requirement)
             If Check Then
                 If Me.BaseType.IdentBytes(i).ValueNum < 1 Then
                     meNode.Add("[" & tstr & "]")
                 ElseIf Me.BaseType.IdentBytes(i).ValueNum = 1 Then
                     tValue = Me.getPropertyStr(tstr, First)
-                    If XTQ Then
+                    If Visible Then
                         newNode = meNode.Add(tstr & " = " & tValue)
                         newNode.Tag = "O:" + CStr(Me.ID) + "->" + tstr
                         Me.Parent.CheckSel(newNode)
                     End If
                 Else
                     If InStr(Me.BaseType.IdentBytes(i).Name, "->") = 0 Then
-                        If XTQ Then
+                        If Visible Then
                             Dim TN As TreeNode = meNode.Add(tstr)
                             Dim VarNum As Integer
                             For VarNum = 0 To Me.BaseType.IdentBytes(i).ValueNum - 1
@@ -585,7 +572,7 @@ Err1:
     Private Sub DrawReferenceNode(ByRef meNode As TreeNodeCollection, ByRef aObjID As Integer, Optional ByVal Complex As Boolean = False, Optional ByVal DontDrawName As Boolean = False)
         Dim First As Integer = 6
         Dim Check As Boolean
-        Dim XTQ As Boolean
+        Dim Visible As Boolean
         Dim i As Integer
         Dim tstr As String
         Dim tName As String
@@ -598,11 +585,11 @@ Err1:
         For i = 1 To Me.BaseType.IdentBytes.Count
             tstr = Me.BaseType.IdentBytes(i).Name
             Check = True
-            XTQ = True
+            Visible = True
             ' tNum keeps the ValueNum of the "Value" entry for every later entry. Entries before
             ' it see 0 and only set the label.
-            If Me.BaseType.IdentBytes(i).Name = "Value" Then tNum = CInt(Me.BaseType.IdentBytes(i).ValueNum)
-            If InStr(tstr, "#", CompareMethod.Text) > 0 Then XTQ = False
+            If Me.BaseType.IdentBytes(i).Name = "Value" Then tNum = Me.BaseType.IdentBytes(i).ValueNum
+            If InStr(tstr, "#", CompareMethod.Text) > 0 Then Visible = False
             If Me.BaseType.IdentBytes(i).Requirement <> "" Then Check = Me.getProperty(Me.BaseType.IdentBytes(i).Requirement)
             If Check Then
                 If tNum < 1 Then
@@ -642,7 +629,7 @@ Err1:
                 End If
             End If
             ' The node is removed only when the entry is both hidden and fails its requirement.
-            If Not (XTQ Or Check) Then newNode.Remove()
+            If Not (Visible Or Check) Then newNode.Remove()
         Next
     End Sub
 

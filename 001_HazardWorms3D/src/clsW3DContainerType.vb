@@ -8,7 +8,7 @@ Friend Class clsW3DContainerType
 
     Public ContainerNumSpec As Integer
 
-    Private Parent As clsW3DPackage ';class must only be instaciated by w3dPackage.bindType to ensure safe parents
+    Private Parent As clsW3DPackage ';class must only be instaciated by clsW3DPackage.AddContainerType to ensure safe parents
 
     Public IdentBytes As New Collection
 

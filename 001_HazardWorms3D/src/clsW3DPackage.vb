@@ -103,7 +103,6 @@ Public Class clsW3DPackage
         Dim SepPos As Integer
         Dim ConName As String
         Dim ContID As Integer
-        Dim ReqPropertyName As String
         Dim OCont As clsW3DContainer
 
         ' The "O:" form uses the number directly as a 1-based collection index. Any other name is
@@ -112,7 +111,6 @@ Public Class clsW3DPackage
         SepPos = InStr(VarName, ClassSep, CompareMethod.Text)
         Try
             ConName = Mid(VarName, 1, SepPos - 1)
-            ReqPropertyName = Mid(VarName, SepPos + Len(ClassSep))
             If Left(ConName, 2) = "O:" Then
                 ContID = CInt(Mid(ConName, 3))
             Else
@@ -143,11 +141,11 @@ Public Class clsW3DPackage
         AddContainer = Container.Count
     End Function
     Friend Function AddContainer2(ByVal TypeName As String, ByVal StartOffset As Integer) As Integer
-        Dim blubber As Integer
+        Dim ContID As Integer
 
-        blubber = AddContainer(TypeName, StartOffset)
+        ContID = AddContainer(TypeName, StartOffset)
         ' A length of zero is what Load treats as a container whose type could not be read.
-        AddContainer2 = Container(blubber).Length
+        AddContainer2 = Container(ContID).Length
     End Function
     Friend Function AddString(ByVal Text As String, ByVal Pos As Integer) As Integer
         Dim NewArraySize As Integer
@@ -359,14 +357,14 @@ Public Class clsW3DPackage
                     cAccTypeNum = cAccTypeNum + 1
                     'ermittel was der nächste Container ist
                     'And set adjacent infos like length of what my know data structure
-                    For Each [cType] As clsW3DContainerType In ContainerType
+                    For Each aContType As clsW3DContainerType In ContainerType
                         ' CTNR blocks are matched to types in declaration order, so all containers
                         ' of one type must come before those of the next.
-                        If [cType].ContainerNum < [cType].ContainerNumSpec Then
+                        If aContType.ContainerNum < aContType.ContainerNumSpec Then
                             contTypFound = True
-                            ContLength = AddContainer2([cType].Name, ctr)
+                            ContLength = AddContainer2(aContType.Name, ctr)
                             If ContLength = 0 Then
-                                NewContainerTypeName = [cType].Name
+                                NewContainerTypeName = aContType.Name
                             End If
                             Exit For
                         End If
@@ -417,7 +415,6 @@ Public Class clsW3DPackage
     Public Function ToXML() As String
         Dim xOstring As String
         Dim head As Integer
-        Dim xOFound As Boolean = False
 
         AddTextLine(xOstring, "<?xml version='1.0' ?>", False)
         AddTextLine(xOstring, "<xomArchive>", False)
@@ -428,7 +425,6 @@ Public Class clsW3DPackage
             ' the enclosing elements.
             If aCont.BaseType.FullName = "XDataBank" Then
                 aCont.getXML(xOstring, head)
-                xOFound = True
                 Exit For
             End If
         Next
@@ -461,9 +457,7 @@ Public Class clsW3DPackage
     End Sub
     Public Function GetVariableArray(Optional ByVal BaseVar As String = "") As String()
         Dim oStr(0) As String
-        Dim head As Integer
 
-        head = 0
         For Each item As clsW3DContainer In Container
             item.GetVariableArray(oStr, BaseVar)
         Next
@@ -511,7 +505,6 @@ Public Class clsW3DPackage
         Dim ContID As Integer
         Dim ReqPropertyName As String
         Dim OCont As clsW3DContainer
-        Dim Prop As String
 
         ' Resolves names like VariableCont, but answers False instead of showing message boxes.
         SepPos = InStr(VarName, ClassSep, CompareMethod.Text)
@@ -532,7 +525,7 @@ Public Class clsW3DPackage
         Else
             Try
                 ' A property counts as present if its value can be read as a string.
-                Prop = OCont.getPropertyStr(ReqPropertyName)
+                OCont.getPropertyStr(ReqPropertyName)
             Catch ex As ArgumentException
                 Return False
             End Try
