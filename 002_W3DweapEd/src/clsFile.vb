@@ -27,7 +27,6 @@ Class clsFile
     Public Function Load(ByVal aFilename As String, Optional ByVal doAdd As Boolean = False) As Boolean
         Dim InFile As Integer
         Dim BackupBytes() As Byte
-        Dim Array2() As Integer
         Dim Length As Integer
 
         If Unloaded Then
@@ -55,9 +54,7 @@ Class clsFile
             FileGet(InFile, BackupBytes)
             Array.Copy(BackupBytes, 0, aBytes, Length + 1, BackupBytes.Length)
         End If
-        ReDim Array2(0)
-        Array2(0) = InFile
-        FileClose(Array2)
+        FileClose(InFile)
 
 
         Load = True
@@ -110,10 +107,7 @@ Class clsFile
         End If
 
         ' close
-        Dim Array2() As Integer
-        ReDim Array2(0)
-        Array2(0) = OutFile
-        FileClose(Array2)
+        FileClose(OutFile)
         Return True
     End Function
 

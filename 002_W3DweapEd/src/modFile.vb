@@ -22,12 +22,10 @@ Module modFile
     On Error GoTo L0
 
     Dim tFile As Short = FreeFile()
-    Dim Arr(0) As Integer
 
     FileOpen(tFile, Path, OpenMode.Binary, OpenAccess.Read, OpenShare.Default, 1)
     GetLOF = LOF(tFile)
-    Arr(0) = tFile
-    FileClose(Arr)
+    FileClose(tFile)
 Exit Function
 
 L0:
@@ -92,14 +90,12 @@ L0:
     Exit Function
   End Function
   Friend Sub setString(ByRef FileNum As Integer, ByRef Offset As Integer, ByRef aWert As String, ByRef aNULL As Boolean)
-    Dim [TRUE] As Boolean = True
-
     Dim aByte As Byte
 
     FilePut(FileNum, aWert, Offset + 1, False)
 
     ' add a null character if required
-    If aNULL = [TRUE] Then FilePut(FileNum, aByte, Offset + 1 + Len(aWert))
+    If aNULL = True Then FilePut(FileNum, aByte, Offset + 1 + Len(aWert))
   End Sub
 
   '' Get a single floating point number
@@ -182,8 +178,6 @@ L0:
   ''' Len(aWert) must still be inside the array.
   ''' </summary>
   Friend Sub setString(ByRef ByteArray() As Byte, ByRef Offset As Integer, ByRef aWert As String, ByRef aNULL As Boolean)
-    Dim [TRUE] As Boolean = True
-
     Dim loopCount As Integer
 
     For loopCount = 0 To Len(aWert) - 1
@@ -191,7 +185,7 @@ L0:
     Next loopCount
 
     ' add a null character if required
-    If aNULL = [TRUE] Then ByteArray(Offset + Len(aWert)) = 0
+    If aNULL = True Then ByteArray(Offset + Len(aWert)) = 0
   End Sub
   ''' <summary>
   ''' Linear scan from StartOffset that tests the first character and then compares Len(FindValue)
@@ -287,11 +281,7 @@ L0:
     Next i
   End Sub
   Friend Function getInteger(ByRef ByteArray() As Byte, ByRef StartOffset As Integer) As Integer
-    Dim result As Integer
-
-    result = BitConverter.ToInt32(ByteArray, StartOffset)
-
-    Return result
+    Return BitConverter.ToInt32(ByteArray, StartOffset)
   End Function
   Friend Sub setInteger(ByRef ByteArray() As Byte, ByRef StartOffset As Integer, ByVal aValue As Integer)
     Dim aByteBuffer() As Byte
@@ -315,11 +305,7 @@ L0:
     Next i
   End Sub
   Friend Function getFloat(ByRef ByteArray() As Byte, ByRef StartOffset As Integer) As Single
-    Dim result As Single
-
-    result = BitConverter.ToSingle(ByteArray, StartOffset)
-
-    Return result
+    Return BitConverter.ToSingle(ByteArray, StartOffset)
   End Function
   Friend Sub setFloat(ByRef ByteArray() As Byte, ByRef StartOffset As Integer, ByVal aValue As Single)
     Dim aByteBuffer() As Byte
