@@ -12,9 +12,9 @@ Class clsW3DOption
 
     Protected Sub DefOptionItem(ByRef theControl As System.Windows.Forms.Control, ByRef ControlNum As Integer, Optional ByVal NewText As String = "", Optional ByRef NewTag As System.Object = Nothing, Optional ByVal HeightMulti As Integer = 1)
         theControl.Left = 8
-        theControl.Top = ControlNum * 16
+        theControl.Top = ControlNum * ControlHeight
         theControl.Width = MyPanel.Width - 32
-        theControl.Height = 16 * HeightMulti
+        theControl.Height = ControlHeight * HeightMulti
         theControl.Text = NewText
         theControl.Tag = NewTag
         ControlNum += HeightMulti

@@ -51,7 +51,7 @@ Friend Class clsW3DOptionWeapList
         Dim strTpName As String
         Dim WeaponList As String()
         Dim ItemName As String
-        Dim iWeapon As Integer
+        Dim SepPos As Integer
         Dim iTemp As Integer
         Dim strTempTypeName As String
         Dim IsWeapon As Boolean
@@ -63,12 +63,12 @@ Friend Class clsW3DOptionWeapList
         TagList = New Collection
 
         ' Add "_None_" selection to list
-        iWeapon = theList.Items.Add("_None_")
+        theList.Items.Add("_None_")
         TagList.Add("", "_None_")
         For iTemp = 1 To UBound(WeaponList)
-            ' Each entry needs the separator; otherwise iWeapon is 0 and Mid throws on length -1.
-            iWeapon = InStr(WeaponList(iTemp), WPack.Seperator)
-            strTempTypeName = Mid(WeaponList(iTemp), 1, iWeapon - 1)
+            ' Each entry needs the separator; otherwise SepPos is 0 and Mid throws on length -1.
+            SepPos = InStr(WeaponList(iTemp), WPack.Seperator)
+            strTempTypeName = Mid(WeaponList(iTemp), 1, SepPos - 1)
             ' Only the first entry of each same-name run is handled, so entries must be grouped by
             ' name.
             If ItemName <> strTempTypeName Then
@@ -86,7 +86,7 @@ Friend Class clsW3DOptionWeapList
                     ' matching display names.
                     strTpName = MidRight(ItemName, -(Len(strTpName) + 1))
 
-                    iWeapon = theList.Items.Add(strTpName)
+                    theList.Items.Add(strTpName)
                     ' Collection keys are case-insensitive and unique, so a repeated display name
                     ' or _None_ throws here.
                     TagList.Add(ItemName, strTpName)

@@ -92,7 +92,6 @@ Public Class frmMain
   End Sub
 
   Private Sub lstWeaps_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lstWeaps.SelectedIndexChanged
-    Dim ActType As String = ListTags.Item(lstWeaps.SelectedItem)
     ActWeapon = ListTags.Item(lstWeaps.SelectedItem)
     RedrawAttribs(ActWeapon)
 
@@ -163,9 +162,8 @@ Public Class frmMain
           ' Len(TType) + 1 is the prefix length: 6 + 1 = 7 for "kWeapon", 7 + 1 = 8 for
           ' "kUtility".
           TName = TType & " " & MidRight(getPart(List(i), 1), -(Len(TType) + 1))
-          Dim Key As Integer
 
-          Key = lstWeaps.Items.Add(TName)
+          lstWeaps.Items.Add(TName)
           ' lstWeaps is sorted, so the index returned by Add can shift; the base name is looked up
           ' by display text instead. A repeated display text makes Collection.Add throw.
           ListTags.Add(getPart(List(i), 1), TName)

@@ -18,12 +18,7 @@ Module modW3DweapEd
     Friend DrawingList As Boolean = False
     Public ReadOnly Property ProgramName() As String
         Get
-            Dim strTemp As String
-            ' Literal duplicates ProgName and ProgVer; editing those constants does not change
-            ' this value.
-            strTemp = "Worms 3D Weapon Editor 1.2"
-
-            Return strTemp
+            Return ProgName & " " & ProgVer
         End Get
     End Property
 
