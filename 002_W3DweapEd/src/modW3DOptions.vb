@@ -1,4 +1,4 @@
-Module monW3DOptions
+Module modW3DOptions
     'Platform: All, VB2005 or later
     'Purpose: Adds Options to the Options Panel
     Friend Sub AddOption(ByVal VarName As String, ByRef ControlNum As Integer)
